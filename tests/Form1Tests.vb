@@ -1,0 +1,74 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports WindowsApplication6
+Imports Xunit
+
+' Drives Form1 as a user would, under a display, on the Outlook stand-in's sample store.
+Public Class Form1Tests
+    Private Shared ReadOnly SamplePath As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "sample.pst"))
+    Private Shared ReadOnly SampleSubjects As String() = {"Toplantı notları", "(Konu Yok)", "Haftalık rapor", "Fatura"}
+
+    ' Creates Form1 as the program does, shows it and reads the file through the form's own worker.
+    Private Shared Function OpenStore(path As String) As Form1
+        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Dim form As New Form1()
+        form.Show()
+        Dim worker = CType(GetType(Form1).GetField("_bgWorker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), BackgroundWorker)
+        worker.RunWorkerAsync(path)
+        Do While worker.IsBusy
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
+        Return form
+    End Function
+
+    Private Shared Function Find(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls(name), T)
+    End Function
+
+    Private Shared Function Entries(list As ListBox) As String()
+        Return list.Items.Cast(Of Object)().Select(Function(entry) entry.ToString()).ToArray()
+    End Function
+
+    ' Runs the action, closes the modal box it shows and returns the box's caption and text.
+    Private Shared Function CloseBoxDuring(action As Action) As String
+        Dim shown As String = Nothing
+        Using timer As New System.Windows.Forms.Timer() With {.Interval = 50}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each box As Form In Application.OpenForms
+                        If Not TypeOf box Is Form1 Then
+                            Dim texts = box.GetType().GetFields(BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly).
+                                Where(Function(field) field.FieldType Is GetType(String)).Select(Function(field) field.GetValue(box))
+                            shown = box.Text & ": " & String.Join(" ", texts)
+                            box.Close()
+                            Exit For
+                        End If
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub OpeningAStoreListsTheMailsOfEveryFolderWithoutSyncEntries()
+        Using form = OpenStore(SamplePath)
+            Assert.Equal(SampleSubjects, Entries(Find(Of ListBox)(form, "ListBox1")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpeningAFileThatIsNotAMailboxShowsTheErrorBox()
+        Dim notMbox = Path.GetTempFileName()
+        File.WriteAllText(notMbox, "not a mailbox")
+        Dim form As Form1 = Nothing
+        Dim shown = CloseBoxDuring(Sub() form = OpenStore(notMbox))
+        form.Dispose()
+        File.Delete(notMbox)
+        Assert.StartsWith("Hata: PST dosyası okunurken hata oluştu", shown)
+    End Sub
+End Class
