@@ -57,8 +57,8 @@ Public Class Form1
             MessageBox.Show("PST dosyası okunurken hata oluştu: " & e.Error.Message, "Hata", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
-        ' This removes entries only from ListBox1. EmailItems and AllSubjects keep them, so the
-        ' TextBox1 filter rebuilds the list from EmailItems.
+        ' This removes the entries from ListBox1, EmailItems and AllSubjects, so the TextBox1
+        ' filter never brings them back.
         sil()
     End Sub
 
@@ -129,6 +129,8 @@ Public Class Form1
         For i As Integer = ListBox1.Items.Count - 1 To 0 Step -1
             Dim itemText As String = ListBox1.Items(i).ToString().Trim().ToLower()
             If itemText.StartsWith("eşitleme") Then
+                EmailItems.Remove(TryCast(ListBox1.Items(i), EmailItem))
+                AllSubjects.Remove(ListBox1.Items(i).ToString())
                 ListBox1.Items.RemoveAt(i)
             End If
         Next
@@ -189,7 +191,7 @@ Public Class Form1
         For Each word As String In words
             ' For example, with a limit of 100, a 95-character line plus a 10-character word gives
             ' 106, so the word starts a new line.
-            If (currentLine & " " & word).Trim().Length > maxLineLength Then
+            If (currentLine & word).Trim().Length > maxLineLength Then
                 If currentLine.Length > 0 Then
                     wrappedLines.Add(currentLine.Trim())
                 End If

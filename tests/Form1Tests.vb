@@ -71,4 +71,66 @@ Public Class Form1Tests
         File.Delete(notMbox)
         Assert.StartsWith("Hata: PST dosyası okunurken hata oluştu", shown)
     End Sub
+
+    <Fact>
+    Public Sub SelectingAMailShowsItsWrappedBodyAndAttachments()
+        Using form = OpenStore(SamplePath)
+            Dim mails = Find(Of ListBox)(form, "ListBox1")
+            Dim body = Find(Of ListBox)(form, "ListBox2")
+            mails.SelectedIndex = 0
+            Assert.Equal({"Merhaba ekip, yarınki toplantıda bütçe, takvim ve yeni müşteri talepleri konuşulacak; lütfen önceden",
+                          "hazırlanın. Notlar ektedir."}, Entries(body))
+            Assert.Equal("Eklenti: Var (1)", Find(Of Label)(form, "Label1").Text)
+            mails.SelectedIndex = 1
+            Assert.Equal({"(İçerik Yok)"}, Entries(body))
+            Assert.Equal("Eklenti: Yok", Find(Of Label)(form, "Label1").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TypingFiltersSubjectsAndClearingRestoresThemWithoutSyncEntries()
+        Using form = OpenStore(SamplePath)
+            Dim filter = Find(Of TextBox)(form, "TextBox1")
+            Dim mails = Find(Of ListBox)(form, "ListBox1")
+            filter.Text = "RAPOR"
+            Assert.Equal({"Haftalık rapor"}, Entries(mails))
+            filter.Text = "eşit"
+            Assert.Empty(Entries(mails))
+            filter.Text = ""
+            Assert.Equal(SampleSubjects, Entries(mails))
+        End Using
+    End Sub
+
+    ' Points the Desktop at a temporary home folder, so that no test writes to the real one.
+    Private Shared Function TemporaryDesktop() As String
+        Dim home = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(Path.Combine(home, ".config"))
+        File.WriteAllText(Path.Combine(home, ".config", "user-dirs.dirs"), "XDG_DESKTOP_DIR=""" & home & "/Desktop""" & vbLf)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(home, ".config"))
+        Return Path.Combine(home, "Desktop")
+    End Function
+
+    <Fact>
+    Public Sub SavingWritesTheAttachmentsIntoADesktopFolderNamedAfterTheSubject()
+        Dim desktop = TemporaryDesktop()
+        Using form = OpenStore(SamplePath)
+            Find(Of ListBox)(form, "ListBox1").SelectedIndex = 0
+            Dim shown = CloseBoxDuring(Sub() Find(Of Button)(form, "Button2").PerformClick())
+            Assert.StartsWith("Bilgi: Ekler başarıyla 'Toplantı notları'", shown)
+            Assert.Equal("Toplantı notları:" & vbLf & "1. Bütçe" & vbLf & "2. Takvim" & vbLf,
+                         File.ReadAllText(Path.Combine(desktop, "Toplantı notları", "notlar.txt")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavingWarnsWithoutASelectionOrWithoutAttachments()
+        Dim desktop = TemporaryDesktop()
+        Using form = OpenStore(SamplePath)
+            Dim save = Find(Of Button)(form, "Button2")
+            Assert.StartsWith("Uyarı: Lütfen", CloseBoxDuring(Sub() save.PerformClick()))
+            Find(Of ListBox)(form, "ListBox1").SelectedIndex = 1
+            Assert.StartsWith("Bilgi: Seçilen e-postada ek bulunmamaktadır.", CloseBoxDuring(Sub() save.PerformClick()))
+        End Using
+        Assert.False(Directory.Exists(desktop))
+    End Sub
 End Class
