@@ -30,33 +30,24 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class MAPIFolder
-        Private ReadOnly filePath As String
-
         Public ReadOnly Property Items As New Items()
+        Public ReadOnly Property Folders As New Folders()
 
-        ''' <summary>Throws FormatException when the file is not an mbox mailbox.</summary>
+        ''' <summary>Reads the file and, once, its subfolders. Throws FormatException when one is not an mbox mailbox.</summary>
         Public Sub New(path As String)
-            filePath = path
             Using stream = File.OpenRead(path)
                 Dim parser As New MimeParser(stream, MimeFormat.Mbox)
                 Do Until parser.IsEndOfStream
                     Items.Add(New MailItem(parser.ParseMessage()))
                 Loop
             End Using
+            Dim subFolderPath = path & ".sbd"
+            If Directory.Exists(subFolderPath) Then
+                For Each subFile In Directory.GetFiles(subFolderPath).OrderBy(Function(name) name, StringComparer.Ordinal)
+                    Folders.Add(New MAPIFolder(subFile))
+                Next
+            End If
         End Sub
-
-        Public ReadOnly Property Folders As Folders
-            Get
-                Dim subFolders As New Folders()
-                Dim subFolderPath = filePath & ".sbd"
-                If Directory.Exists(subFolderPath) Then
-                    For Each subFile In Directory.GetFiles(subFolderPath).OrderBy(Function(name) name, StringComparer.Ordinal)
-                        subFolders.Add(New MAPIFolder(subFile))
-                    Next
-                End If
-                Return subFolders
-            End Get
-        End Property
     End Class
 
     Public Class Items
