@@ -16,6 +16,8 @@ Public Class Form1
     End Sub
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        ' While a file is still being read, the button opens no other one.
+        If bgWorker.IsBusy Then Return
         Dim openFileDialog As New OpenFileDialog()
         openFileDialog.Filter = "PST Dosyaları|*.pst"
         openFileDialog.Title = "Bir PST Dosyası Seçin"
@@ -31,7 +33,6 @@ Public Class Form1
             AllSubjects.Clear()
             Label1.Text = "Eklenti: -"
 
-            ' RunWorkerAsync throws if the worker is still busy from an earlier file.
             bgWorker.RunWorkerAsync(pstFilePath)
         End If
     End Sub
@@ -67,9 +68,10 @@ Public Class Form1
         Dim outlookNamespace As [NameSpace] = outlookApp.GetNamespace("MAPI")
 
         outlookNamespace.AddStore(pstFilePath)
-        ' AddStore does not return the store it opens, so this takes the last top-level folder as
-        ' the PST's root and assumes the new store is listed last.
-        Dim pstFolder As MAPIFolder = outlookNamespace.Folders.GetLast()
+        ' AddStore does not return the store it opens, so this looks the store up by its file. A
+        ' file that was already attached is found the same way.
+        Dim pstFolder As MAPIFolder = outlookNamespace.Stores.Cast(Of Store)().
+            First(Function(store) String.Equals(store.FilePath, pstFilePath, StringComparison.OrdinalIgnoreCase)).GetRootFolder()
         ' This counts all items in all subfolders, non-mail items included, so the percentage can
         ' reach 100.
         Dim totalItems As Integer = GetTotalItemCount(pstFolder)
@@ -245,8 +247,17 @@ Public Class Form1
                 Directory.CreateDirectory(folderPath)
             End If
 
+            ' A name that an earlier attachment of this mail took gets a number, as in "a (2).txt".
+            Dim usedNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For Each attachment As Attachment In mail.Attachments
-                Dim attachmentPath As String = Path.Combine(folderPath, MakeFilenameSafe(attachment.FileName))
+                Dim safeName As String = MakeFilenameSafe(attachment.FileName)
+                Dim fileName As String = safeName
+                Dim number As Integer = 1
+                Do Until usedNames.Add(fileName)
+                    number += 1
+                    fileName = Path.GetFileNameWithoutExtension(safeName) & " (" & number & ")" & Path.GetExtension(safeName)
+                Loop
+                Dim attachmentPath As String = Path.Combine(folderPath, fileName)
                 attachment.SaveAsFile(attachmentPath)
             Next
 

@@ -10,13 +10,15 @@ Public Class Form1Tests
     Private Shared ReadOnly SamplePath As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "sample.pst"))
     Private Shared ReadOnly SampleSubjects As String() = {"Toplantı notları", "(Konu Yok)", "Haftalık rapor", "Fatura"}
 
-    ' Creates Form1 as the program does, shows it and reads the file through the form's own worker.
-    Private Shared Function OpenStore(path As String) As Form1
+    ' Creates Form1 as the program does, shows it and reads the file through the form's own worker,
+    ' running whileReading, if given, before the reading ends.
+    Private Shared Function OpenStore(path As String, Optional whileReading As Action(Of Form1) = Nothing) As Form1
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim form As New Form1()
         form.Show()
         Dim worker = CType(GetType(Form1).GetField("_bgWorker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), BackgroundWorker)
         worker.RunWorkerAsync(path)
+        whileReading?.Invoke(form)
         Do While worker.IsBusy
             Application.DoEvents()
             Thread.Sleep(10)
@@ -56,6 +58,14 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub OpeningAStoreListsTheMailsOfEveryFolderWithoutSyncEntries()
+        ' "Aç" opens no dialog while a file is still being read.
+        Dim shownWhileReading As String = "not clicked"
+        Using form = OpenStore(SamplePath, Sub(reading) shownWhileReading = CloseBoxDuring(Sub() Find(Of Button)(reading, "Button1").PerformClick()))
+            Assert.Null(shownWhileReading)
+            Assert.Equal(SampleSubjects, Entries(Find(Of ListBox)(form, "ListBox1")))
+        End Using
+        ' A file that is already attached, opened again after another one, lists its own mails.
+        OpenStore(Path.Combine(SamplePath & ".sbd", "Arsiv")).Dispose()
         Using form = OpenStore(SamplePath)
             Assert.Equal(SampleSubjects, Entries(Find(Of ListBox)(form, "ListBox1")))
         End Using
@@ -119,6 +129,10 @@ Public Class Form1Tests
             Assert.StartsWith("Bilgi: Ekler başarıyla 'Toplantı notları'", shown)
             Assert.Equal("Toplantı notları:" & vbLf & "1. Bütçe" & vbLf & "2. Takvim" & vbLf,
                          File.ReadAllText(Path.Combine(desktop, "Toplantı notları", "notlar.txt")))
+            ' Two attachments with the same name are both kept.
+            Find(Of ListBox)(form, "ListBox1").SelectedIndex = 3
+            CloseBoxDuring(Sub() Find(Of Button)(form, "Button2").PerformClick())
+            Assert.Equal({"Kasım", "Aralık"}, {"fatura.txt", "fatura (2).txt"}.Select(Function(name) File.ReadAllText(Path.Combine(desktop, "Fatura", name))))
         End Using
     End Sub
 

@@ -7,26 +7,47 @@ Imports MimeKit
 Namespace Microsoft.Office.Interop.Outlook
 
     Public Class Application
+        ' One profile for the whole process, as Outlook keeps one: a store stays attached once added.
+        Private Shared ReadOnly Profile As New [NameSpace]()
+
         Public Function GetNamespace(type As String) As [NameSpace]
-            Return New [NameSpace]()
+            Return Profile
         End Function
     End Class
 
     Public Class [NameSpace]
-        Public ReadOnly Property Folders As New Folders()
+        Public ReadOnly Property Stores As New Stores()
 
-        ''' <summary>Reads the file as an mbox mailbox and adds it as the last top-level folder.</summary>
+        ''' <summary>Reads the file as an mbox mailbox and adds it as the last store, unless it is already attached.</summary>
         Public Sub AddStore(store As Object)
-            Folders.Add(New MAPIFolder(CStr(store)))
+            Dim path = CStr(store)
+            If Not Stores.Any(Function(attached) String.Equals(attached.FilePath, path, StringComparison.OrdinalIgnoreCase)) Then
+                Stores.Add(New Store(path))
+            End If
         End Sub
+    End Class
+
+    Public Class Stores
+        Inherits List(Of Store)
+    End Class
+
+    Public Class Store
+        Private ReadOnly root As MAPIFolder
+
+        Public Sub New(path As String)
+            root = New MAPIFolder(path)
+            FilePath = path
+        End Sub
+
+        Public ReadOnly Property FilePath As String
+
+        Public Function GetRootFolder() As MAPIFolder
+            Return root
+        End Function
     End Class
 
     Public Class Folders
         Inherits List(Of MAPIFolder)
-
-        Public Function GetLast() As MAPIFolder
-            Return Me.LastOrDefault()
-        End Function
     End Class
 
     Public Class MAPIFolder
